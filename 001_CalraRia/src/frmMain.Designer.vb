@@ -484,7 +484,6 @@ Partial Class frmMain
         Me.numDstId.Name = "numDstId"
         Me.numDstId.Size = New System.Drawing.Size(60, 19)
         Me.numDstId.TabIndex = 73
-        Me.numDstId.Value = New Decimal(New Integer() {120, 0, 0, 0})
         '
         'btnIoTx
         '
@@ -535,6 +534,7 @@ Partial Class frmMain
         Me.tbDstId.TickFrequency = 10
         Me.tbDstId.TickStyle = System.Windows.Forms.TickStyle.TopLeft
         Me.tbDstId.Value = 120
+        Me.numDstId.Value = New Decimal(New Integer() {120, 0, 0, 0})
         '
         'txtIOCmd
         '

@@ -174,10 +174,11 @@ Public Class frmMain
             Return
         End If
 
-        ' The newest packet goes on top. Selecting it runs lstIncomingData_SelectedIndexChanged,
-        ' which fills the labels.
+        ' The newest packet goes on top and is selected. Mono keeps index 0 selected across the
+        ' Insert and raises no SelectedIndexChanged, so the labels are filled here as well.
         Me.lstIncomingData.Items.Insert(0, sDat)
         Me.lstIncomingData.SelectedIndex = 0
+        lstIncomingData_SelectedIndexChanged(Me.lstIncomingData, EventArgs.Empty)
     End Sub
 
     Private Sub lstIncomingData_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles lstIncomingData.SelectedIndexChanged

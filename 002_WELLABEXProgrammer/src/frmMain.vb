@@ -390,10 +390,10 @@ Public Class frmMain
                                 lblWellabexSerial.Text = "FAKE"
                                 Throw New Exception("接続されているのは WELLABEX-Lite ではありません")
                             End If
-                            ' The serial number is everything after the 4-character prefix, e.g.
+                            ' The serial number is everything after the 9-character prefix, e.g.
                             ' "WELLABEX#1234" shows "1234".
-                            If (Mid(sInfo.strMsg, 1, 4) = "WELLABEX#") Then
-                                lblWellabexSerial.Text = TXT_LBL_SERIAL_BASE + Mid(sInfo.strMsg, 5)
+                            If (Mid(sInfo.strMsg, 1, 9) = "WELLABEX#") Then
+                                lblWellabexSerial.Text = TXT_LBL_SERIAL_BASE + Mid(sInfo.strMsg, 10)
                                 appStateNewState(E_APP_STATE.IDENTIFY_FLASH)
                             Else
                                 Throw New Exception("TWEシリアル番号取得に失敗しました。再試行してください。")

@@ -1,4 +1,4 @@
-Module modProtocolFlash
+Public Module modProtocolFlash
     Public Enum E_FLASH_PROTOCOL_MSG
         FINISHED = 0
         PROGRESS = 1
