@@ -6,7 +6,7 @@ Application mode: one child, ID 1, whose DO1-DO4 are wired to its DI1-DI4 and PW
 (0x400 gives 2000 mV). Its 0x81 report goes out once a second; an 0x80 command to ID 1 or 120 sets
 its outputs, and an input counts as used once its output has been set.
 Program mode: it answers the binary frames (change baud, read memory, flash ID, select flash, erase,
-write) on a flash image that it keeps in the file --flash names.
+write) on a flash image that it keeps in the file --flash names (erased when new).
 With --ftdi SERIAL it is a stick: it registers with the FTDI stand-in (stubs/FTD2XX_NET), which hands
 it the CBUS writes that drive RESET (CBUS0) and PGM (CBUS1). RESET released while PGM is held starts
 program mode, released with PGM free application mode. Without --ftdi it is a plain adapter and
@@ -40,8 +40,13 @@ class Stick:
         self.args = args
         self.mac = bytes.fromhex(args.mac or '001BC501' + '2' + args.serial)
         self.flash = bytearray(b'\xff' * FLASH_SIZE)
-        self.flash_file = open(args.flash, 'w+b') if args.flash else None
-        self.save_flash(0, len(self.flash))
+        self.flash_file = None
+        if args.flash:
+            self.flash_file = os.fdopen(os.open(args.flash, os.O_RDWR | os.O_CREAT), 'r+b')
+            kept = self.flash_file.read()
+            if len(kept) == FLASH_SIZE:
+                self.flash[:] = kept
+        self.save_flash(0, FLASH_SIZE)
         self.master, self.slave = pty.openpty()
         tty.setraw(self.slave)
         self.link = '/dev/ttyUSB%d' % args.n

@@ -64,7 +64,6 @@ Public Class ProgrammerTests
 
     <Fact>
     Public Sub Start_PreselectsTheFirmwareOfItsCommandLine()
-        startStick(63, "--ftdi RRS63")
         Dim strFirm As String = firmware(300)
         Dim objProgram As Process = Process.Start("mono", Path.Combine(strStubs, "..", "002_WELLABEXProgrammer", "src", "bin", "Debug", "net48", "WELLABEXProgrammer.exe") & " " & strFirm)
         Try
@@ -188,14 +187,15 @@ Public Class ProgrammerTests
 
     <Fact>
     Public Sub Write_ErasesAndWritesInBlocksWithProgress()
+        ' A flash that holds zeros must be erased past the end of the firmware.
+        File.WriteAllBytes(strFlash, New Byte(160 * 1024 - 1) {})
         startStick(73, "--ftdi RRS73 --flash " & strFlash)
         Dim frm As frmMain = showChecked()
-        Dim strFirm As String = firmware(2000)
-        drop(frm.btnFileOpen, strFirm)
-        Assert.True(waitFor(Function() frm.lblStatus.Text = WRITE_OK))
-        ' Rewritten shorter, the flash must have been erased past its end.
-        File.WriteAllBytes(strFirm, File.ReadAllBytes(firmware(700)))
-        frm.txtTemp.BackColor = SystemColors.Control
+        Dim strFirm As String = firmware(1000)
+        frm.cmbComPort.SelectedIndex = 0
+        drop(frm.txtTemp, strFirm)
+        frm.cmbComPort.SelectedItem = "COM73" & STICK
+        Assert.True(waitFor(Function() frm.lblStatus.Text = CHECK_OK))
 
         frm.btnProgram.PerformClick()
         Assert.True(waitFor(Function() frm.lblStatus.Text = WRITE_OK))

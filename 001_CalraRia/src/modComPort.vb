@@ -116,10 +116,8 @@ Public Module modComPort
                 Return
             End If
             objSerial = Nothing
-            ' The reader stops within its read timeout; it may be waiting on the caller's window.
-            If (thrRead IsNot Thread.CurrentThread) Then
-                thrRead.Join(500)
-            End If
+            ' The reader stops within its read timeout, unless it waits on the caller's window.
+            thrRead.Join(500)
             objPort.Close()
         End Sub
 
