@@ -211,28 +211,27 @@ Public Class frmMain
                     If (cbDI4.Enabled) Then cbDI4.Checked = ((objSensPay.iBtnMask And &H8) = &H8)
 
                     ' A reading of 0xFFFF marks an unused channel. Its track bar is greyed and
-                    ' keeps its last value. The track bars only accept 0-2000, and a larger
-                    ' reading throws into the empty Catch below, so the controls after it keep
-                    ' their old state.
+                    ' keeps its last value. The track bars only reach 2000, so a larger reading
+                    ' puts its bar at the top; its label shows the reading.
                     tbAD1.Enabled = objSensPay(0) <> &HFFFF
                     tbAD2.Enabled = objSensPay(1) <> &HFFFF
                     tbAD3.Enabled = objSensPay(2) <> &HFFFF
                     tbAD4.Enabled = objSensPay(3) <> &HFFFF
 
                     If (tbAD1.Enabled) Then
-                        tbAD1.Value = objSensPay(0)
+                        tbAD1.Value = Math.Min(objSensPay(0), tbAD1.Maximum)
                         lblAD1.Text = objSensPay(0).ToString()
                     End If
                     If (tbAD2.Enabled) Then
-                        tbAD2.Value = objSensPay(1)
+                        tbAD2.Value = Math.Min(objSensPay(1), tbAD2.Maximum)
                         lblAD2.Text = objSensPay(1).ToString()
                     End If
                     If (tbAD3.Enabled) Then
-                        tbAD3.Value = objSensPay(2)
+                        tbAD3.Value = Math.Min(objSensPay(2), tbAD3.Maximum)
                         lblAD3.Text = objSensPay(2).ToString()
                     End If
                     If (tbAD4.Enabled) Then
-                        tbAD4.Value = objSensPay(3)
+                        tbAD4.Value = Math.Min(objSensPay(3), tbAD4.Maximum)
                         lblAD4.Text = objSensPay(3).ToString()
                     End If
                 End If
@@ -408,7 +407,8 @@ Public Class frmMain
     Private Sub btnResetLiteR_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnResetLiteR.Click
         Try
             ' The port is closed before the reset and reopened after it. If no port is chosen,
-            ' serEnt is Nothing, and the exception is swallowed by the empty Catch.
+            ' serEnt is Nothing and nothing is said; a failing reset or reopen is shown as a
+            ' failing port.
             If (Me.serEnt.bIsFtdiCtl) Then
                 Me.serObject.doDisConnect()
                 Me.serObject.resetLiteR(serEnt, False)
@@ -417,7 +417,7 @@ Public Class frmMain
                 MsgBox("RenmeRioStick ちゃいますよ")
             End If
         Catch ex As Exception
-
+            If (Not IsNothing(serEnt)) Then serObject_Err(Me, ex.Message)
         End Try
     End Sub
 End Class

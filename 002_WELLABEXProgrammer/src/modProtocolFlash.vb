@@ -53,11 +53,6 @@ Public Module modProtocolFlash
         End Sub
 
         Public Sub Receive(ByVal sender As Object, ByRef aBytes() As Byte, ByVal iLen As Integer) Implements modProtocolFlash.IProtocolWorker.Receive
-            ' These fields are written before the status check, so even a failed reply replaces
-            ' them.
-            sFlashData.iIdFlashManufacturer = aBytes(2)
-            sFlashData.iIdFlashType = aBytes(3)
-
             If aBytes(0) <> &H28 Or aBytes(1) <> &H0 Then
                 RaiseEvent Err(Me, E_FLASH_PROTOCOL_MSG.ERR_STATE, aBytes(1), "Change Baud (" + aBytes(1).ToString() + ")")
             Else
