@@ -1,6 +1,6 @@
 Imports System.IO
-Imports modProtocolFlash
-Imports modComPort
+Imports WELLABEX_Programmer.modProtocolFlash
+Imports WELLABEX_Programmer.modComPort
 
 Public Class frmMain
 
