@@ -22,7 +22,7 @@ Public Class ComPortTests
         Dim objEnt As New clsComEntry()
         objEnt.strPath = "/dev/ttyUSB" & n
         objEnt.iBaud = 38400
-        objPort.doConnet(objEnt)
+        objPort.doConnect(objEnt)
         Return objPeer
     End Function
 

@@ -242,7 +242,7 @@ Public Class ProgrammerTests
         Dim objEnt As New modComPort.clsComEntry()
         objEnt.strPath = "/dev/ttyUSB76"
         objEnt.iBaud = 115200
-        objPort.doConnet(objEnt)
+        objPort.doConnect(objEnt)
         Assert.True(waitFor(Function() objReport IsNot Nothing AndAlso objReport.objFormat IsNot Nothing))
         objPort.doDisConnect()
     End Sub

@@ -93,7 +93,7 @@ Public Class frmMain
         Try
             ' The entry's own baud rate is overwritten on every connect.
             serEnt.iBaud = 115200 'デフォルトボーレートはTWELiteのもの
-            serObject.doConnet(serEnt)
+            serObject.doConnect(serEnt)
         Catch ex As Exception
             MsgBox("COMポートに接続できません")
         End Try
@@ -332,7 +332,7 @@ Public Class frmMain
         Me.updateIOCmd()
     End Sub
 
-    Private Sub pbOut3_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tbOut3.Scroll
+    Private Sub tbOut3_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tbOut3.Scroll
         handleTbChange(tbOut3, lblOut3)
         Me.updateIOCmd()
     End Sub
@@ -412,7 +412,7 @@ Public Class frmMain
             If (Me.serEnt.bIsFtdiCtl) Then
                 Me.serObject.doDisConnect()
                 Me.serObject.resetLiteR(serEnt, False)
-                Me.serObject.doConnet(serEnt)
+                Me.serObject.doConnect(serEnt)
             Else
                 MsgBox("RenmeRioStick ちゃいますよ")
             End If

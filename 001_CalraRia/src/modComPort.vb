@@ -95,7 +95,7 @@ Public Module modComPort
         End Function
 
         '''entry.iBaud, 8N1 で開く。開けなければ例外
-        Public Sub doConnet(ByVal objent As clsComEntry)
+        Public Sub doConnect(ByVal objent As clsComEntry)
             Dim objPort As New SerialPort(objent.strPath, objent.iBaud, Parity.None, 8, StopBits.One)
             ' Mono raises no DataReceived: a thread of our own reads, waking this often to stop.
             objPort.ReadTimeout = 20

@@ -338,7 +338,7 @@ Public Class frmMain
                         lblStatus.Text = "WELLABEX-Lite とシリアル通信中"
                         lblWellabexSerial.Text = "WELLABEX-Lite シリアル番号: " + TXT_LBL_SERIAL_NA
                         pgrbWrite.Value = 0
-                        ' The port is closed first so that doConnet reopens it with the baud rate
+                        ' The port is closed first so that doConnect reopens it with the baud rate
                         ' set just below.
                         serObject.doDisConnect()
                         ' Adapters that can drive the program and reset lines get resetLiteR
@@ -351,7 +351,7 @@ Public Class frmMain
                         Try
                             ''  set safe baud rate.
                             serEnt.iBaud = 38400    ' defualt 115.2kbps in UART mode on P-Pro01 board.
-                            serObject.doConnet(serEnt)
+                            serObject.doConnect(serEnt)
                         Catch ex As Exception
 
                         End Try
@@ -403,7 +403,7 @@ Public Class frmMain
                 Case E_APP_STATE.IDENTIFY_FLASH
                     Select Case (sInfo.eId)
                         Case E_FLASH_PROTOCOL_MSG.NEW_STATE
-                            prtclObject.identfyFlash()
+                            prtclObject.identifyFlash()
                         Case E_FLASH_PROTOCOL_MSG.FINISHED
                             appStateNewState(E_APP_STATE.SELECT_FLASH)
                     End Select

@@ -433,7 +433,7 @@ Public Module modProtocolFlash
             objWorker = New clsPwReadMacAddr(objPort, sFlashInfo)
         End Sub
 
-        Public Sub identfyFlash()
+        Public Sub identifyFlash()
             objWorker = New clsPwIdentifyFlash(objPort, sFlashInfo)
         End Sub
         Public Sub selectFlash()
