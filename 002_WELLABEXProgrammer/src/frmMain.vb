@@ -107,9 +107,9 @@ Public Class frmMain
         prtclObject = New clsProtocol(serObject)
         delegProtocolInfo = New subDelegProtocolInfo(AddressOf handleDelegProtocolInfo)
 
-        Dim it As Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
-        Dim asmName As System.Reflection.AssemblyName = it.GetName
-        Me.Text = Me.Text + " (" + asmName.Version.ToString() + ")"
+        Dim myAssembly As Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
+        Dim myAssemblyName As System.Reflection.AssemblyName = myAssembly.GetName
+        Me.Text = Me.Text + " (" + myAssemblyName.Version.ToString() + ")"
 
         eState = E_APP_STATE.NULL
         bStateNew = False
@@ -168,40 +168,40 @@ Public Class frmMain
 
         ' COMポート選択
 
-        Dim s As String = CType(cmbComPort.Items(cmbComPort.SelectedIndex), String)
+        Dim strComPort As String = CType(cmbComPort.Items(cmbComPort.SelectedIndex), String)
         ' The lookup key is the text before the first space, e.g. "COM3 - desc" gives "COM3",
         ' matching the "COM" + number keys built in rescanSerPorts.
-        Dim q As Integer = InStr(s, " ")
-        If (q <> 0) Then
-            s = Mid(s, 1, q - 1)
+        Dim idxBlank As Integer = InStr(strComPort, " ")
+        If (idxBlank <> 0) Then
+            strComPort = Mid(strComPort, 1, idxBlank - 1)
         End If
 
         ' A Hashtable returns Nothing for a missing key, so an unknown entry leaves serEnt unset.
-        Dim x As clsComEntry = lstComPorts(s)
-        If (IsNothing(x)) Then
+        Dim objent As clsComEntry = lstComPorts(strComPort)
+        If (IsNothing(objent)) Then
             Return
         End If
-        serEnt = x
+        serEnt = objent
 
-        TextBox1.Text = x.strName + vbCrLf
+        TextBox1.Text = objent.strName + vbCrLf
         lblPortDesc.Text = ""
         cbxSafeSerial.Checked = True
 
-        btnReset.Visible = x.bIsFtdiCtl
-        If (Not IsNothing(x.strFtdiSerial)) Then
-            TextBox1.Text = TextBox1.Text + "FTDI Ser#: " + x.strFtdiSerial + vbCrLf
-            lblPortDesc.Text += "FTDI Ser#: " + x.strFtdiSerial + vbCrLf
+        btnReset.Visible = objent.bIsFtdiCtl
+        If (Not IsNothing(objent.strFtdiSerial)) Then
+            TextBox1.Text = TextBox1.Text + "FTDI Ser#: " + objent.strFtdiSerial + vbCrLf
+            lblPortDesc.Text += "FTDI Ser#: " + objent.strFtdiSerial + vbCrLf
             ' Safe mode defaults on and is turned off only for ports that report an FTDI serial
             ' number.
             cbxSafeSerial.Checked = False
         End If
-        If (Not IsNothing(x.strFtdiDesc)) Then
-            TextBox1.Text = TextBox1.Text + "FTDI Desc: " + x.strFtdiDesc + vbCrLf
-            lblPortDesc.Text += "FTDI Desc: " + x.strFtdiDesc + vbCrLf
+        If (Not IsNothing(objent.strFtdiDesc)) Then
+            TextBox1.Text = TextBox1.Text + "FTDI Desc: " + objent.strFtdiDesc + vbCrLf
+            lblPortDesc.Text += "FTDI Desc: " + objent.strFtdiDesc + vbCrLf
         End If
-        If (x.bIsFtdiCtl) Then
+        If (objent.bIsFtdiCtl) Then
             TextBox1.Text = TextBox1.Text + "Control PGM/RESET" + vbCrLf
-            lblPortDesc.Text += "プログラムモード自動" & x.strFtdiDesc & vbCrLf
+            lblPortDesc.Text += "プログラムモード自動" & objent.strFtdiDesc & vbCrLf
         End If
 
         ' 1 means check only: SELECT_FLASH then finishes with 接続OK instead of erasing. The file
@@ -290,9 +290,9 @@ Public Class frmMain
     ''' <param name="msg"></param>
     ''' <remarks></remarks>
     Private Sub appStateSendMsg(msg As E_FLASH_PROTOCOL_MSG)
-        Dim s As New sProtocolInfo
-        s.eId = msg
-        appStateMachine(s)
+        Dim sInfo As New sProtocolInfo
+        sInfo.eId = msg
+        appStateMachine(sInfo)
     End Sub
     ''' <summary>
     ''' プロトコル・ステートマシン：遷移のための宣言用
@@ -302,9 +302,9 @@ Public Class frmMain
     Private Sub appStateNewState(stat As E_APP_STATE)
         ' The flag is set only when the state actually changes, so re-entering the current state
         ' never re-sends NEW_STATE.
-        Dim bc As Boolean = (eState = stat)
+        Dim bSame As Boolean = (eState = stat)
         eState = stat
-        If (Not bc) Then
+        If (Not bSame) Then
             bStateNew = True
         End If
     End Sub
@@ -480,14 +480,14 @@ Public Class frmMain
     ''' <remarks></remarks>
     Private Sub prtclObject_Err(sender As System.Object, iId As Integer, iParam As Integer, strMsg As System.String) Handles prtclObject.Err
         ' 即時ではだめ？
-        Dim a As New sProtocolInfo
-        a.bErr = True
-        a.eId = CType(iId, E_FLASH_PROTOCOL_MSG)
-        a.iParam = iParam
-        a.strMsg = strMsg
+        Dim sInfo As New sProtocolInfo
+        sInfo.bErr = True
+        sInfo.eId = CType(iId, E_FLASH_PROTOCOL_MSG)
+        sInfo.iParam = iParam
+        sInfo.strMsg = strMsg
         ' Invoke blocks the protocol's calling thread until the state machine has run on the UI
         ' thread. The machine may then call back into prtclObject.
-        Me.Invoke(delegProtocolInfo, a)
+        Me.Invoke(delegProtocolInfo, sInfo)
     End Sub
     ''' プロトコルで発生したメッセージをここにメッセージング
     ''' </summary>
@@ -497,12 +497,12 @@ Public Class frmMain
     ''' <param name="strMsg"></param>
     ''' <remarks></remarks>
     Private Sub prtclObject_Notify(sender As System.Object, iId As Integer, iParam As Integer, strMsg As System.String) Handles prtclObject.Notify
-        Dim a As New sProtocolInfo
-        a.bErr = False
-        a.eId = CType(iId, E_FLASH_PROTOCOL_MSG)
-        a.iParam = iParam
-        a.strMsg = strMsg
-        Me.Invoke(delegProtocolInfo, a)
+        Dim sInfo As New sProtocolInfo
+        sInfo.bErr = False
+        sInfo.eId = CType(iId, E_FLASH_PROTOCOL_MSG)
+        sInfo.iParam = iParam
+        sInfo.strMsg = strMsg
+        Me.Invoke(delegProtocolInfo, sInfo)
     End Sub
 
     ''' <summary>
@@ -513,19 +513,19 @@ Public Class frmMain
     ''' <remarks></remarks>
     Private Sub btnFileOpen_Click(sender As System.Object, e As System.EventArgs) Handles btnFileOpen.Click
 
-        Dim op As New OpenFileDialog
+        Dim dlgOpen As New OpenFileDialog
 
-        op.InitialDirectory = "."
-        op.Filter = "バイナリファイル(*.bin)|*.bin|すべてのファイル(*.*)|*.*"
-        op.FilterIndex = 2
-        op.Title = "開くファイルを選択してください"
-        op.RestoreDirectory = True
-        op.CheckFileExists = True
-        op.CheckPathExists = True
+        dlgOpen.InitialDirectory = "."
+        dlgOpen.Filter = "バイナリファイル(*.bin)|*.bin|すべてのファイル(*.*)|*.*"
+        dlgOpen.FilterIndex = 2
+        dlgOpen.Title = "開くファイルを選択してください"
+        dlgOpen.RestoreDirectory = True
+        dlgOpen.CheckFileExists = True
+        dlgOpen.CheckPathExists = True
 
-        If op.ShowDialog() = DialogResult.OK Then
-            If (checkFirmHeader(op.FileName)) Then
-                btnFileOpen.Text = op.FileName
+        If dlgOpen.ShowDialog() = DialogResult.OK Then
+            If (checkFirmHeader(dlgOpen.FileName)) Then
+                btnFileOpen.Text = dlgOpen.FileName
                 If (eState = E_APP_STATE.NULL And (Not IsNothing(serEnt))) Then
                     iStateMachineNumber = 0
                     appStateSendMsg(E_FLASH_PROTOCOL_MSG.START)
@@ -548,7 +548,7 @@ Public Class frmMain
         checkFirmHeader = False
         bFileFound = False
         ' The array has five elements, and only the first four are read and checked.
-        Dim t(4) As Byte
+        Dim abyHeader(4) As Byte
         Dim fs As FileStream = Nothing
         Try
             fs = New FileStream(strFileName, FileMode.Open, FileAccess.Read)
@@ -562,20 +562,20 @@ Public Class frmMain
                 Throw New Exception
             End If
 
-            fs.Read(t, 0, 4)
+            fs.Read(abyHeader, 0, 4)
             Dim bAns As Boolean = True
 
             ''' WELLABEX-Lite: ヘッダーを読んで内容を確認する
-            If (t(0) <> 4) Then
+            If (abyHeader(0) <> 4) Then
                 bAns = False
             End If
-            If (t(1) <> 3) Then
+            If (abyHeader(1) <> 3) Then
                 bAns = False
             End If
-            If (t(2) <> 0) Then '' must be zero 
+            If (abyHeader(2) <> 0) Then '' must be zero 
                 bAns = False
             End If
-            If (t(3) <> 8) Then '' bit3 = WELLABEX-Lite, bit(0,1) = qutoad 
+            If (abyHeader(3) <> 8) Then '' bit3 = WELLABEX-Lite, bit(0,1) = qutoad 
                 bAns = False
             End If
             bFileFound = bAns
@@ -611,14 +611,14 @@ Public Class frmMain
         cmbComPort.Items.Add("-- COMポート --")
 
         For Each iNum As Integer In lstComPortsSortNum
-            Dim x As clsComEntry = lstComPorts.Item("COM" + iNum.ToString())
-            If Not (IsNothing(x)) Then
-                Dim strBuff As String = x.strName
-                If (x.bIsFtdiCtl) Then
+            Dim objent As clsComEntry = lstComPorts.Item("COM" + iNum.ToString())
+            If Not (IsNothing(objent)) Then
+                Dim strBuff As String = objent.strName
+                If (objent.bIsFtdiCtl) Then
                     If (iLiteR = -1) Then
                         iLiteR = cmbComPort.Items.Count
                     End If
-                    strBuff = strBuff + " - " + x.strFtdiDesc
+                    strBuff = strBuff + " - " + objent.strFtdiDesc
                 End If
                 cmbComPort.Items.Add(strBuff)
             End If
@@ -640,9 +640,9 @@ Public Class frmMain
     ''' <remarks></remarks>
     Private Sub enableControl(ByVal bEnabled As Object)
 
-        Dim c As Control
-        For Each c In lstControls
-            c.Enabled = bEnabled
+        Dim comp As Control
+        For Each comp In lstControls
+            comp.Enabled = bEnabled
         Next
 
     End Sub
@@ -657,9 +657,9 @@ Public Class frmMain
 
         ' Stepping through index 0 makes SelectedIndexChanged fire again for the same port, which
         ' starts a fresh connection check. Assigning the same index would raise no event.
-        Dim i As Integer = cmbComPort.SelectedIndex
+        Dim idxSel As Integer = cmbComPort.SelectedIndex
         cmbComPort.SelectedIndex = 0
-        cmbComPort.SelectedIndex = i
+        cmbComPort.SelectedIndex = idxSel
 
     End Sub
 

@@ -46,9 +46,9 @@ Public Module modProtocolFlash
             objPort = objP
             sFlashData = objF
             ' The array holds two bytes, but only the first is sent.
-            Dim se(1) As Byte
-            se(0) = &H1
-            objPort.Talk(&H27, &H28, se, 1, 100)
+            Dim abySend(1) As Byte
+            abySend(0) = &H1
+            objPort.Talk(&H27, &H28, abySend, 1, 100)
 
         End Sub
 
@@ -76,28 +76,28 @@ Public Module modProtocolFlash
             objPort = objP
             sFlashData = objF
 
-            Dim se(6) As Byte
-            Dim a As Byte()
+            Dim abySend(6) As Byte
+            Dim abyAddr As Byte()
             Dim iAddr As Int64
 
             iAddr = &H1001570
-            a = BitConverter.GetBytes(iAddr)
+            abyAddr = BitConverter.GetBytes(iAddr)
 
 
-            ' The address goes out as 4 little-endian bytes, then an 8 in se(4). se has 7
+            ' The address goes out as 4 little-endian bytes, then an 8 in abySend(4). abySend has 7
             ' elements, so 7 bytes are sent.
             If (BitConverter.IsLittleEndian) Then
-                se(0) = a(0)
-                se(1) = a(1)
-                se(2) = a(2)
-                se(3) = a(3)
-                se(4) = &H8
-                se(5) = &H0
+                abySend(0) = abyAddr(0)
+                abySend(1) = abyAddr(1)
+                abySend(2) = abyAddr(2)
+                abySend(3) = abyAddr(3)
+                abySend(4) = &H8
+                abySend(5) = &H0
 
             Else
                 RaiseEvent Err(Me, E_FLASH_PROTOCOL_MSG.ERR_OTHER, 0, "Flash Write (BigEndian!)")
             End If
-            objPort.Talk(&H1F, &H20, se, se.Length, &H3E8)
+            objPort.Talk(&H1F, &H20, abySend, abySend.Length, &H3E8)
 
         End Sub
 
@@ -172,10 +172,10 @@ Public Module modProtocolFlash
             objPort = objP
             sFlashData = objF
 
-            Dim se(1) As Byte
-            se(0) = iFlashID
+            Dim abySend(1) As Byte
+            abySend(0) = iFlashID
 
-            objPort.Talk(&H2C, &H2D, se, 1, 1000)
+            objPort.Talk(&H2C, &H2D, abySend, 1, 1000)
 
         End Sub
 
@@ -312,14 +312,14 @@ Public Module modProtocolFlash
             iLen = iDataLen - iDataIdx
             If iLen > BLOCK_SIZE Then iLen = BLOCK_SIZE
 
-            Dim a As Byte()
-            a = BitConverter.GetBytes(iDataIdx)
+            Dim abyOffset As Byte()
+            abyOffset = BitConverter.GetBytes(iDataIdx)
 
             If (BitConverter.IsLittleEndian) Then
-                abyDataBlock(0) = a(0)
-                abyDataBlock(1) = a(1)
-                abyDataBlock(2) = a(2)
-                abyDataBlock(3) = a(3)
+                abyDataBlock(0) = abyOffset(0)
+                abyDataBlock(1) = abyOffset(1)
+                abyDataBlock(2) = abyOffset(2)
+                abyDataBlock(3) = abyOffset(3)
             Else
                 RaiseEvent Err(Me, E_FLASH_PROTOCOL_MSG.ERR_OTHER, 0, "Flash Write (BigEndian!)")
             End If
