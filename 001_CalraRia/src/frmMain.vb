@@ -62,7 +62,7 @@ Public Class frmMain
             Return
         End If
 
-        strComPort = CStr(Me.cmbComPort.Items(Me.cmbComPort.SelectedIndex))
+        strComPort = Me.cmbComPort.Items(Me.cmbComPort.SelectedIndex)
         ' Entries may read "COMn - description". Only the text before the first space is the key
         ' into lstComPorts.
         idxBlank = InStr(strComPort, " ")
@@ -143,7 +143,7 @@ Public Class frmMain
     Private Sub enableControl(ByVal bEnabled As Object)
         'comboBox/button全体を操作（TextBoxは動かないようにする）
         For Each comp As Control In Me.lstControls
-            comp.Enabled = CBool(bEnabled)
+            comp.Enabled = bEnabled
         Next
     End Sub
 
@@ -306,7 +306,7 @@ Public Class frmMain
             Next
 
             Dim objPay As New clsDataPayloadIO_0x80(val, msk, arrAinp)
-            Dim byWhom As Byte = CByte(Me.tbDstId.Value)
+            Dim byWhom As Byte = Me.tbDstId.Value
             ' IDs 101-119 have no meaning here and are sent as 120, which addresses all child
             ' nodes.
             If (byWhom > 100) Then

@@ -64,9 +64,9 @@ Public Class frmMain
         Dim strFiles As String()
         strFiles = e.Data.GetData(DataFormats.FileDrop, False)
         ' Only the first dropped file is used. A missing file leaves the caption unchanged.
-        If File.Exists(strFiles(0).ToString()) Then
-            If checkFirmHeader(strFiles(0).ToString()) Then
-                btnFileOpen.Text = strFiles(0).ToString()
+        If File.Exists(strFiles(0)) Then
+            If checkFirmHeader(strFiles(0)) Then
+                btnFileOpen.Text = strFiles(0)
                 ' A valid file starts a full write straight away, but only when idle and a port is
                 ' selected.
                 If (eState = E_APP_STATE.NULL And (Not IsNothing(serEnt))) Then
@@ -152,7 +152,7 @@ Public Class frmMain
     Private Sub cmbComPort_SelectedIndexChanged(sender As Object, e As System.EventArgs) Handles cmbComPort.SelectedIndexChanged
 
         ' COMポート選択ステータス表示初期化
-        lblWellabexSerial.Text = "WELLABEX-Lite シリアル番号: " + TXT_LBL_SERIAL_NA
+        lblWellabexSerial.Text = TXT_LBL_SERIAL_BASE + TXT_LBL_SERIAL_NA
 
         serEnt = Nothing
         If (IsNothing(lstComPorts) Or cmbComPort.SelectedIndex = 0) Then
@@ -168,7 +168,7 @@ Public Class frmMain
 
         ' COMポート選択
 
-        Dim strComPort As String = CType(cmbComPort.Items(cmbComPort.SelectedIndex), String)
+        Dim strComPort As String = cmbComPort.Items(cmbComPort.SelectedIndex)
         ' The lookup key is the text before the first space, e.g. "COM3 - desc" gives "COM3",
         ' matching the "COM" + number keys built in rescanSerPorts.
         Dim idxBlank As Integer = InStr(strComPort, " ")
@@ -221,7 +221,7 @@ Public Class frmMain
         '' handle by sender.
         If (Not IsNothing(sPrtclInfo.strMsg)) Then
             ' New log lines are prepended, so the newest entry is always at the top.
-            TextBox1.Text = "" & sPrtclInfo.eId.ToString() + "/" + sPrtclInfo.iParam.ToString() + ":" & sPrtclInfo.strMsg + vbCrLf + TextBox1.Text
+            TextBox1.Text = sPrtclInfo.eId.ToString() + "/" + sPrtclInfo.iParam.ToString() + ":" & sPrtclInfo.strMsg + vbCrLf + TextBox1.Text
         End If
         appStateMachine(sPrtclInfo)
     End Sub
@@ -336,7 +336,7 @@ Public Class frmMain
                             Throw New Exception("")
                         End If
                         lblStatus.Text = "WELLABEX-Lite とシリアル通信中"
-                        lblWellabexSerial.Text = "WELLABEX-Lite シリアル番号: " + TXT_LBL_SERIAL_NA
+                        lblWellabexSerial.Text = TXT_LBL_SERIAL_BASE + TXT_LBL_SERIAL_NA
                         pgrbWrite.Value = 0
                         ' The port is closed first so that doConnect reopens it with the baud rate
                         ' set just below.
@@ -482,7 +482,7 @@ Public Class frmMain
         ' 即時ではだめ？
         Dim sInfo As New sProtocolInfo
         sInfo.bErr = True
-        sInfo.eId = CType(iId, E_FLASH_PROTOCOL_MSG)
+        sInfo.eId = iId
         sInfo.iParam = iParam
         sInfo.strMsg = strMsg
         ' Invoke blocks the protocol's calling thread until the state machine has run on the UI
@@ -499,7 +499,7 @@ Public Class frmMain
     Private Sub prtclObject_Notify(sender As System.Object, iId As Integer, iParam As Integer, strMsg As System.String) Handles prtclObject.Notify
         Dim sInfo As New sProtocolInfo
         sInfo.bErr = False
-        sInfo.eId = CType(iId, E_FLASH_PROTOCOL_MSG)
+        sInfo.eId = iId
         sInfo.iParam = iParam
         sInfo.strMsg = strMsg
         Me.Invoke(delegProtocolInfo, sInfo)

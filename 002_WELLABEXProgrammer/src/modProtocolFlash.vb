@@ -97,7 +97,7 @@ Public Module modProtocolFlash
             Else
                 RaiseEvent Err(Me, E_FLASH_PROTOCOL_MSG.ERR_OTHER, 0, "Flash Write (BigEndian!)")
             End If
-            objPort.Talk(&H1F, &H20, abySend, abySend.Length, &H3E8)
+            objPort.Talk(&H1F, &H20, abySend, abySend.Length, 1000)
 
         End Sub
 
@@ -180,7 +180,6 @@ Public Module modProtocolFlash
         End Sub
 
         Public Sub Receive(ByVal sender As Object, ByRef aBytes() As Byte, ByVal iLen As Integer) Implements modProtocolFlash.IProtocolWorker.Receive
-            Dim iFlashStatus As Integer = aBytes(1)
             If aBytes(0) <> &H2D Or aBytes(1) <> &H0 Then
                 RaiseEvent Err(Me, E_FLASH_PROTOCOL_MSG.ERR_STATE, aBytes(1), "Flash Select (" + aBytes(1).ToString() + ")")
             Else
@@ -204,7 +203,6 @@ Public Module modProtocolFlash
         End Sub
 
         Public Sub Receive(ByVal sender As Object, ByRef aBytes() As Byte, ByVal iLen As Integer) Implements modProtocolFlash.IProtocolWorker.Receive
-            Dim iFlashStatus As Integer = aBytes(1)
             If aBytes(0) <> &H8 Or aBytes(1) <> &H0 Then
                 RaiseEvent Err(Me, E_FLASH_PROTOCOL_MSG.ERR_STATE, aBytes(1), "Flash Erase (" + aBytes(1).ToString() + ")")
             Else
@@ -245,7 +243,7 @@ Public Module modProtocolFlash
 
             ' The first block is sent from the constructor; later blocks are driven by Receive. A
             ' failed open throws so that writeFlash can report it.
-            If (openFile()) = True Then
+            If openFile() Then
                 timStart = DateTime.Now
                 performWrite()
             Else
@@ -338,7 +336,6 @@ Public Module modProtocolFlash
         End Sub
 
         Public Sub Receive(ByVal sender As Object, ByRef aBytes() As Byte, ByVal iLen As Integer) Implements modProtocolFlash.IProtocolWorker.Receive
-            Dim iFlashStatus As Integer = aBytes(1)
 
             ' Once the last block is acknowledged, any further reply is ignored, so FINISHED is
             ' raised at most once.
