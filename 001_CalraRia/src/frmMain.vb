@@ -261,7 +261,7 @@ Public Class frmMain
     End Sub
 
     Private Sub updateIOCmd()
-        Dim arrAinp(3) As UInt16
+        Dim arrPwm(3) As UInt16
         ' CheckStateChanged and Scroll can fire while the form is still being built. The command
         ' is only built once frmMain_Load has finished.
         If (Not _bLoad) Then
@@ -286,26 +286,26 @@ Public Class frmMain
             If (Me.cbDO3.CheckState = CheckState.Checked) Then val += 4
             If (Me.cbDO4.CheckState = CheckState.Checked) Then val += 8
 
-            arrAinp(0) = Me.tbOut1.Value
-            arrAinp(1) = Me.tbOut2.Value
-            arrAinp(2) = Me.tbOut3.Value
-            arrAinp(3) = Me.tbOut4.Value
-            For idxAinp As Integer = 0 To 3
+            arrPwm(0) = Me.tbOut1.Value
+            arrPwm(1) = Me.tbOut2.Value
+            arrPwm(2) = Me.tbOut3.Value
+            arrPwm(3) = Me.tbOut4.Value
+            For idxPwm As Integer = 0 To 3
                 ' Slider range is 0-130. Above 110 sends 0xFFFF, which marks the channel as unset.
                 ' 100-110 all send full scale, so the top of the range has some slack. Keep this
                 ' in step with handleTbChange.
-                If (arrAinp(idxAinp) > 110) Then
-                    arrAinp(idxAinp) = &HFFFF
-                ElseIf (arrAinp(idxAinp) >= 100 And arrAinp(idxAinp) <= 110) Then
-                    arrAinp(idxAinp) = &H400
+                If (arrPwm(idxPwm) > 110) Then
+                    arrPwm(idxPwm) = &HFFFF
+                ElseIf (arrPwm(idxPwm) >= 100 And arrPwm(idxPwm) <= 110) Then
+                    arrPwm(idxPwm) = &H400
                 Else
                     ' Maps the slider to a 0-0x400 duty, where 100 % is 0x400. For example, 50
                     ' gives 50 * 1024 / 100 = 512, and 33 gives 337.92, which is stored as 338.
-                    arrAinp(idxAinp) = arrAinp(idxAinp) * &H400 / 100.0
+                    arrPwm(idxPwm) = arrPwm(idxPwm) * &H400 / 100.0
                 End If
             Next
 
-            Dim objPay As New clsDataPayloadIO_0x80(val, msk, arrAinp)
+            Dim objPay As New clsDataPayloadIO_0x80(val, msk, arrPwm)
             Dim byWhom As Byte = Me.tbDstId.Value
             ' IDs 101-119 have no meaning here and are sent as 120, which addresses all child
             ' nodes.
